@@ -103,6 +103,7 @@ Public Class FormsTests
     Public Sub ErrorActionLogsAndTheLogMovesToOldPastItsLimit()
         Dim lsOld As String = Path.ChangeExtension(csLog, ".old")
         Dim loMethod As MethodBase = MethodBase.GetCurrentMethod
+        File.Delete(csLog)
         Dim lsLogged As String = Logged(Sub() Assert.True(ErrorAction(loMethod, "Extended", "Info", "More", Not Modal, LogOnly)))
 
         Assert.Matches("^\d{4}\.\d\d\.\d\d \d\d:\d\d:\d\d:\d{3}; Error; CSVImporter\.Tests\.FormsTests Void ErrorActionLogsAndTheLogMovesToOldPastItsLimit\(\); Info More; Extended\r?\n$", lsLogged)
