@@ -188,47 +188,21 @@ Module SqlServer
     End Function
 
     ''' <summary>
-    ''' Character types only: NVARCHAR and NCHAR in UTF-16, VARCHAR and CHAR in the collation's
-    ''' code page. A maximum length of &amp;HFFFF marks a value sent in chunks (PLP).
+    ''' NVARCHAR in UTF-16 and VARCHAR in the collation's code page, each with a USHORT length
+    ''' (&amp;HFFFF: NULL). Values sent in chunks (maximum length &amp;HFFFF) are not served.
     ''' </summary>
     Private Function ReadValue(ByVal _bMessage() As Byte, ByRef _iPos As Integer) As Object
         Dim lbType As Byte = _bMessage(_iPos)
-        Dim loEncoding As Encoding
-        Dim loValue As New MemoryStream
+        Dim liLength As Integer = BitConverter.ToUInt16(_bMessage, _iPos + 8)
 
-        Select Case lbType
-            Case &HE7, &HEF
-                loEncoding = Encoding.Unicode
-            Case &HA7, &HAF
-                loEncoding = coAnsi
-            Case Else
-                Throw New NotSupportedException("TDS type " & lbType & " is not served.")
-        End Select
-
-        Dim lbPLP As Boolean = BitConverter.ToUInt16(_bMessage, _iPos + 1) = &HFFFF
-        _iPos += 8
-
-        If lbPLP Then
-            If BitConverter.ToInt64(_bMessage, _iPos) = -1 Then
-                _iPos += 8
-                Return DBNull.Value
-            End If
-            _iPos += 8
-            Do
-                Dim liChunk As Integer = BitConverter.ToInt32(_bMessage, _iPos)
-                loValue.Write(_bMessage, _iPos + 4, liChunk)
-                _iPos += 4 + liChunk
-                If liChunk = 0 Then Exit Do
-            Loop
-        Else
-            Dim liLength As Integer = BitConverter.ToUInt16(_bMessage, _iPos)
-            _iPos += 2
-            If liLength = &HFFFF Then Return DBNull.Value
-            loValue.Write(_bMessage, _iPos, liLength)
-            _iPos += liLength
+        If (lbType <> &HE7 AndAlso lbType <> &HA7) OrElse BitConverter.ToUInt16(_bMessage, _iPos + 1) = &HFFFF Then
+            Throw New NotSupportedException("TDS type " & lbType & " of this size is not served.")
         End If
+        _iPos += 10
+        If liLength = &HFFFF Then Return DBNull.Value
 
-        Return loEncoding.GetString(loValue.ToArray())
+        _iPos += liLength
+        Return If(lbType = &HE7, Encoding.Unicode, coAnsi).GetString(_bMessage, _iPos - liLength, liLength)
     End Function
 
     Private Function Execute(ByVal _oDB As SqliteConnection, ByVal _sSQL As String, ByVal _oParameters As List(Of SqliteParameter)) As Byte()
