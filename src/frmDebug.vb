@@ -21,10 +21,10 @@ Public Class frmDebug
 
         Try
 
-            AddToLog("Application starts.", "I")
-
-            ' Must be set before goDebugLog is created, since AddToLog writes only in debug mode.
+            ' Must be set before anything is logged, since AddToLog writes only in debug mode.
             gbIsInDebugMode = clsRegistry.IsDebugMode
+
+            AddToLog("Application starts.", "I")
 
             If gbIsInDebugMode Then
                 goDebugLog = New dDebugLog(AddressOf AddToLog)
@@ -202,7 +202,7 @@ Public Class frmDebug
 
         Dim lbRet As Object = False
         Dim lmCommand As OleDbCommand
-        Dim lmDataReader As OleDbDataReader
+        Dim lmDataReader As OleDbDataReader = Nothing
 
         Dim loDatabase As clsDatabase
 
@@ -248,12 +248,12 @@ Public Class frmDebug
                 lbRet = True
             End If
 
-            lmDataReader.Close()
-
-            CloseOLEDB()
-
         Catch ex As Exception
             ErrorAction(System.Reflection.MethodInfo.GetCurrentMethod, ex.ToString, ex.Message, String.Empty, Not Modal, True)
+        Finally
+            If lmDataReader IsNot Nothing Then lmDataReader.Close()
+
+            CloseOLEDB()
         End Try
 
         Return CBool(lbRet)
@@ -328,7 +328,7 @@ Public Class frmDebug
         Dim lsTMFields() As String
         Dim loDataList As SortedList(Of String, String)
         Dim lbSaveThisRow As Boolean = False
-        Dim lmDataReader As StreamReader
+        Dim lmDataReader As StreamReader = Nothing
         Dim lsLine As String
         Dim lsContinuationLine As String
 
@@ -449,8 +449,6 @@ Public Class frmDebug
 
                         End If
                     End While
-
-                    CloseSQLDB()
                 Else
                     AddToLog("CopyData() Error while reading " & _oDatabase.csSource, "I")
                 End If
@@ -460,6 +458,10 @@ Public Class frmDebug
 
         Catch ex As Exception
             ErrorAction(System.Reflection.MethodInfo.GetCurrentMethod, ex.ToString, ex.Message, String.Empty, Not Modal, True)
+        Finally
+            If lmDataReader IsNot Nothing Then lmDataReader.Close()
+
+            If coDBConnMSSQL IsNot Nothing Then CloseSQLDB()
         End Try
     End Sub
 

@@ -59,7 +59,7 @@ Public Class frmMessage
       SetIcon(_nType)
 
     Catch ex As Exception
-      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", False, True, False)
+      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", String.Empty, False, True)
 
     End Try
   End Sub
@@ -83,7 +83,7 @@ Public Class frmMessage
       SetIcon(_nType)
 
     Catch ex As Exception
-      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", False, True, False)
+      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", String.Empty, False, True)
 
     End Try
   End Sub
@@ -99,7 +99,7 @@ Public Class frmMessage
       SetIcon(_nType)
 
     Catch ex As Exception
-      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", False, True, False)
+      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", String.Empty, False, True)
 
     End Try
   End Sub
@@ -138,7 +138,7 @@ Public Class frmMessage
       End Select
 
     Catch ex As Exception
-      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", False, True, False)
+      Call ErrorAction(System.Reflection.MethodBase.GetCurrentMethod, "EXTENDED TEXT", "SHORT INFO", String.Empty, False, True)
 
     End Try
 
@@ -171,7 +171,7 @@ Public Class frmMessage
     Else
       ' Yes in question mode is reported as OK.
       Me.DialogResult = Windows.Forms.DialogResult.OK
-      Me.Hide()
+      Me.Close()
     End If
 
   End Sub
@@ -198,7 +198,7 @@ Public Class frmMessage
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
       End If
     End If
-    Me.Hide()
+    Me.Close()
 
   End Sub
 #End Region

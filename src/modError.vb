@@ -54,6 +54,7 @@ Public Module modError
                 frm = New frmMessage(enErrType.enError, CStr(IIf(_sInfoText2 <> "", _sInfoText1 & vbCrLf & _sInfoText2, _sInfoText1)), sExtendedText & _sExtendedText)
                 If _bModal = True Then
                     frm.ShowDialog()
+                    frm.Dispose()
                 Else
                     frm.Show()
                 End If

@@ -31,8 +31,9 @@ Module modLogFile
 
             Dim sDataFileName As String = Path.Combine(csFilePath, csFileName)
 
-            ' Milliseconds are padded to three digits, e.g. 7 becomes "007".
-            sSB.Append(Date.Now.ToString("yyyy.MM.dd HH:mm:ss:") + Format(Date.Now.Millisecond, "00#"))
+            ' One clock read for the whole stamp. Milliseconds are padded to three digits, e.g. 7 becomes
+            ' "007".
+            sSB.Append(Date.Now.ToString("yyyy.MM.dd HH:mm:ss:fff"))
             sSB.Append("; " & _sPrefix & "; ")
             sSB.Append(_sModule)
             sSB.Append(" ")

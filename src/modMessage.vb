@@ -35,6 +35,7 @@ Public Module modMessage
                 frm = New frmMessage(_enType, _sInfoText, sExtendedText & _sExtendedText)
                 If _bDialog = True Then
                     frm.ShowDialog()
+                    frm.Dispose()
                 Else
                     frm.Show()
                 End If
