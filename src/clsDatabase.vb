@@ -1,6 +1,7 @@
 Option Explicit On
 ''' <summary>
-''' Settings for one database: connection, target table and column, and CSV parsing options.
+''' Settings for one database: connection, target table, the [FieldsNames] column that holds its
+''' CSV header names, and CSV parsing options.
 ''' </summary>
 Public Class clsDatabase
 
@@ -11,11 +12,11 @@ Public Class clsDatabase
 
   'csv importer settings
   Public csDestinationTable As String
-  Public csDestinationColumn As String
+  Public csFieldsColumn As String
   Public csSource As String
   Public csSeparator As String
   Public csValueBoundary As String
-  Public cbConcatShorLines As String
+  Public cbConcatShortLines As String
 
   'fields settings
   Public coFields As colPBFields

@@ -225,17 +225,17 @@ Public Class frmDebug
                 loDatabase.csName = String.Empty & lmDataReader("Name")
                 loDatabase.csConnectionString = String.Empty & lmDataReader("CnnString")
                 loDatabase.csDestinationTable = String.Empty & lmDataReader("DestinationTable")
-                loDatabase.csDestinationColumn = String.Empty & lmDataReader("FiledFieldName")
+                loDatabase.csFieldsColumn = String.Empty & lmDataReader("FiledFieldName")
                 loDatabase.csSource = String.Empty & lmDataReader("Source")
                 loDatabase.csSeparator = String.Empty & lmDataReader("Separator")
                 loDatabase.csValueBoundary = String.Empty & lmDataReader("ValueBoundary")
                 ' Kept as text. CopyData converts it with CBool, so the column must hold something
                 ' CBool can read.
-                loDatabase.cbConcatShorLines = CStr(lmDataReader("ConcatShortLines"))
+                loDatabase.cbConcatShortLines = CStr(lmDataReader("ConcatShortLines"))
 
                 If loDatabase.cbEnabled Then
                     ' ReadIniColumns queries coDBConn, so it must run before CloseOLEDB below.
-                    loDatabase.coFields = ReadIniColumns(loDatabase.csDestinationColumn)
+                    loDatabase.coFields = ReadIniColumns(loDatabase.csFieldsColumn)
 
                     coDatabases.Add(loDatabase)
                 End If
@@ -356,7 +356,7 @@ Public Class frmDebug
 
                         If lsLine IsNot Nothing Then
 
-                            If CBool(_oDatabase.cbConcatShorLines) Then
+                            If CBool(_oDatabase.cbConcatShortLines) Then
                                 If (CountCharInString(lsLine, CChar(_oDatabase.csSeparator)) + 1) < lsTMFields.Length Then
 
                                     ' A line with fewer fields than the header is taken as a value
@@ -390,9 +390,9 @@ Public Class frmDebug
 
                             If lsData.Length = lsTMFields.Length Then
                                 ' A row is saved only if at least one phone column holds a
-                                ' non-empty value made only of characters TryDebugNumber accepts.
-                                ' Invalid phone values are blanked but still inserted with the
-                                ' row.
+                                ' non-empty value made only of characters StripPhoneCharacters
+                                ' removes. Invalid phone values are blanked but still inserted
+                                ' with the row.
                                 lbSaveThisRow = False
 
                                 For liIndex As Integer = 0 To lsTMFields.Length - 1
@@ -416,7 +416,7 @@ Public Class frmDebug
                                                     ' "+49 (30) 123-45" leaves "" and is valid, while
                                                     ' "12a3" leaves "a". The "ERROR" result on an
                                                     ' exception also counts as invalid.
-                                                    If TryDebugNumber(lsData(liIndex)) <> String.Empty Then
+                                                    If StripPhoneCharacters(lsData(liIndex)) <> String.Empty Then
                                                         lsData(liIndex) = String.Empty
                                                     Else
                                                         lbSaveThisRow = True
@@ -469,7 +469,7 @@ Public Class frmDebug
     ''' Returns what remains after removing digits and common phone punctuation. An empty result
     ''' means the value looks like a phone number.
     ''' </summary>
-    Private Function TryDebugNumber(ByVal _sNumber As String) As String
+    Private Function StripPhoneCharacters(ByVal _sNumber As String) As String
 
         Dim lsDigitArray() As String = {"0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "/", "(", ")", "-", " ", "*", "  ", "#", "+", "."}
         Dim lsRet As String
@@ -483,10 +483,10 @@ Public Class frmDebug
             Next
 
             lsRet = Trim(lsRet)
-            TryDebugNumber = lsRet
+            StripPhoneCharacters = lsRet
 
         Catch ex As Exception
-            TryDebugNumber = "ERROR"
+            StripPhoneCharacters = "ERROR"
         End Try
 
     End Function
