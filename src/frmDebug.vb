@@ -127,8 +127,7 @@ Public Class frmDebug
         Dim loSQLBuilder As SqlConnectionStringBuilder
 
         Try
-            Dim lsCnnString = CleanProvider(_sConnectionString)
-            loSQLBuilder = New SqlConnectionStringBuilder(lsCnnString)
+            loSQLBuilder = New SqlConnectionStringBuilder(CleanProvider(_sConnectionString))
 
             AddToLog("Connecting to " & loSQLBuilder.DataSource & ".", "I")
 
@@ -200,7 +199,7 @@ Public Class frmDebug
     ''' </summary>
     Private Function ReadIniDatabase() As Boolean
 
-        Dim lbRet As Object = False
+        Dim lbRet As Boolean = False
         Dim lmCommand As OleDbCommand
         Dim lmDataReader As OleDbDataReader = Nothing
 
@@ -219,7 +218,7 @@ Public Class frmDebug
 
                 loDatabase = New clsDatabase
 
-                loDatabase.cnID = CLng(0 + lmDataReader("Id"))
+                loDatabase.cnID = CLng(lmDataReader("Id"))
                 loDatabase.cbEnabled = CBool(lmDataReader("Enabled"))
                 ' Concatenating with String.Empty makes a NULL column read as an empty string.
                 loDatabase.csName = String.Empty & lmDataReader("Name")
@@ -256,7 +255,7 @@ Public Class frmDebug
             CloseOLEDB()
         End Try
 
-        Return CBool(lbRet)
+        Return lbRet
 
     End Function
 
@@ -270,7 +269,6 @@ Public Class frmDebug
         Dim lmCommand As OleDbCommand
         Dim lmDataReader As OleDbDataReader
         Dim loCollection As colPBFields
-        Dim loColumn As clsPBField
 
         Try
             lmCommand = New OleDb.OleDbCommand("SELECT [FieldNumber],[PBItem],[ColumnName],[" & _sFields.Replace("]", "]]") & "] FROM [FieldsNames]", coDBConn)
@@ -281,7 +279,6 @@ Public Class frmDebug
             AddToLog("Reading CSVImporter_Config.mdb.[FieldsNames]: " & _sFields & ".", "I")
 
             While lmDataReader.Read
-                loColumn = New clsPBField
                 loCollection.Add(String.Empty & lmDataReader(_sFields), _
                                  String.Empty & lmDataReader("PBItem"), _
                                  String.Empty & lmDataReader("ColumnName"), True, "")
@@ -534,11 +531,7 @@ Public Class frmDebug
                 End While
             End If
 
-            Dim lsString As String = _sText
-            lsString = lsString.Replace("'", "")
-            lsString = lsString.Replace(Chr(34), "")
-
-            ClearString = lsString
+            ClearString = _sText.Replace("'", "").Replace(Chr(34), "")
         Catch ex As Exception
             ErrorAction(System.Reflection.MethodInfo.GetCurrentMethod, ex.ToString, ex.Message, String.Empty, Not Modal, True)
             ClearString = String.Empty
